@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Inherits="EMR_InvestigationPackage" CodeFile="InvestigationPackage.aspx.vb" %>
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="EMR_InvestigationPackage" CodeBehind="InvestigationPackage.aspx.vb" %>
 
 <html xmlns="http://www.w3.org/1999/xhtml">
 <head>
@@ -367,7 +367,7 @@
                                                             <input id="hidCPT" runat="server" type="hidden" value='<%#Container.DataItem("CPT")%>' />
                                                         </ItemTemplate>
                                                     </asp:TemplateField>
-                                                    <asp:BoundField DataField="Outlet" HeaderText="Outlet" HeaderStyle-HorizontalAlign="Left"
+                                                    <asp:BoundField DataField="OutletCode" HeaderText="Outlet" HeaderStyle-HorizontalAlign="Left"
                                                         ItemStyle-Width="13%" Visible="false" />
                                                     <asp:TemplateField HeaderText="Act.Qty" HeaderStyle-HorizontalAlign="Left" ItemStyle-Width="10%">
                                                         <ItemTemplate>
@@ -414,8 +414,8 @@
                                     <tr>
                                         <td>
                                             <select id="dpSelect" runat="server" name="select">
-                                                <asp:ListItem Value="L">Low</asp:ListItem>
-                                                <asp:ListItem Value="H">High</asp:ListItem>
+                                                <option value="L">Low</option>
+                                                <option value="H">High</option>
                                             </select>
                                         </td>
                                         <td style="display: none;" align="right">
