@@ -347,15 +347,13 @@
                                                     </asp:TemplateField>
                                                     <asp:TemplateField HeaderText="Description" HeaderStyle-HorizontalAlign="Left" ItemStyle-Width="40%">
                                                         <ItemTemplate>
-                                                            <div id="divItem" runat="server" style="text-overflow: ellipsis; overflow: hidden; float: left">
-                                                                <%#Container.DataItem("Description")%></div>
+                                                            <div id="divItem" runat="server" style="text-overflow: ellipsis; overflow: hidden; float: left"><%#Container.DataItem("Description")%></div>
                                                             <input id="hdnPdCode" runat="server" type="hidden" value='<%# Container.DataItem("PdCode")%>' />
                                                         </ItemTemplate>
                                                     </asp:TemplateField>
                                                     <asp:TemplateField HeaderText="Package" HeaderStyle-HorizontalAlign="Left" ItemStyle-Width="20%">
                                                         <ItemTemplate>
-                                                            <div id="divPkgItem" runat="server" style="text-overflow: ellipsis; overflow: hidden; float: left">
-                                                                <%#Container.DataItem("pkgDesc")%></div>
+                                                            <div id="divPkgItem" runat="server" style="text-overflow: ellipsis; overflow: hidden; float: left"><%#Container.DataItem("pkgDesc")%></div>
                                                             <input id="hdnPKCode" runat="server" type="hidden" value='<%#Container.DataItem("PKCode")%>' />
                                                         </ItemTemplate>
                                                     </asp:TemplateField>

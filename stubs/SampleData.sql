@@ -31,8 +31,8 @@ INSERT INTO package_procedure VALUES
     ('PK001', 'LAB01', 1), ('PK001', 'LAB02', 1), ('PK002', 'LAB03', 1), ('PK002', 'LAB04', 1),
     ('PK003', 'LAB05', 1), ('PK003', 'LAB06', 1), ('PK004', 'LAB07', 1);
 -- Enough packages for a second page of search results.
-INSERT INTO package SELECT 'GEN' || lpad(n::text, 3, '0'), 'General Package ' || n, 'General package', 'GENERAL' FROM generate_series(1, 120) n;
-INSERT INTO package_procedure SELECT 'GEN' || lpad(n::text, 3, '0'), 'LAB07', 1 FROM generate_series(1, 120) n;
+INSERT INTO package SELECT 'PKG' || lpad(n::text, 3, '0'), 'General Package ' || n, 'General package', 'GENERAL' FROM generate_series(1, 120) n;
+INSERT INTO package_procedure SELECT 'PKG' || lpad(n::text, 3, '0'), 'LAB07', 1 FROM generate_series(1, 120) n;
 INSERT INTO scheme_package VALUES ('SCH1', 'PK003');
 
 -- V1's saved consultation: one item billed, one approved, one rejected; V5's has a principal diagnosis.
