@@ -4,12 +4,15 @@
 set -e
 cd "$(dirname "$0")"
 root=$PWD
-if ! command -v fastcgi-mono-server4 nginx psql >/dev/null; then
+if ! (command -v fastcgi-mono-server4 && command -v nginx && command -v pg_ctlcluster && command -v chromedriver) >/dev/null; then
     apt-get update -q
-    DEBIAN_FRONTEND=noninteractive apt-get install -y -q mono-complete mono-fastcgi-server4 nginx-light postgresql
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -q mono-complete mono-fastcgi-server4 nginx-light postgresql chromium chromium-driver
 fi
 npm install --no-audit --no-fund
-mkdir -p src/JS && cp node_modules/jquery/jquery.js src/JS/jquery-1.9.1.js
+# Where the page asks for them; jQuery UI 1.11.3 is not served, 1.13.3 also runs on jQuery 1.9.1.
+mkdir -p src/JS
+cp node_modules/jquery/jquery.js src/JS/jquery-1.9.1.js
+cp node_modules/jquery-ui/dist/jquery-ui.js src/JS/jquery-ui-1.11.3.js
 dotnet build src/App.vbproj
 
 # The site stops before its database is made anew from the schema and the sample data.

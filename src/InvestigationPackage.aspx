@@ -8,8 +8,8 @@
     <link href="../css/jquery.alerts.css" rel="stylesheet" type="text/css" />
     <link href="../snowbox/vseen.css" type="text/css" rel="stylesheet" />
     <script type="text/javascript" src="../JS/jquery.autocomplete.js"></script>
-    <script src="../JS/jquery-ui-1.11.3.js"></script>
     <script src="../JS/jquery-1.9.1.js"></script>
+    <script src="../JS/jquery-ui-1.11.3.js"></script>
     <script src="../JS/jquery.min.js" type="text/javascript"></script>
     <script type="text/javascript" src="../JS/jquery.alerts.js"></script>
     <script type="text/javascript" src="../snowbox/vseen.js"></script>
@@ -87,6 +87,26 @@
             $('#divResultSearch').show();
 
 
+        }
+
+        function MoveCursorToSearchTextEnd() {
+            Search();
+            var txt = document.getElementById('txtSearch');
+            txt.focus();
+            txt.setSelectionRange(txt.value.length, txt.value.length);
+        }
+
+        function ShowError(title, message) {
+            alert(title + ': ' + message);
+        }
+
+        function ShowSuccess() {
+            alert('Saved Successfully.');
+        }
+
+        function numOnly(evt) {
+            var keyvalue = evt.which || evt.keyCode;
+            return keyvalue >= 48 && keyvalue <= 57;
         }
 
         $('#txtTopFrom').select2({ placeholder: " Select From", width: "250px", height: "80%" });
@@ -225,6 +245,12 @@
                                         <td width="10%">
                                             <input id="btnSearch" runat="server" type="submit" value="Search" title="Search"
                                                 style="margin-top: 0px; height: 20px; line-height: 1px;" class="NewButton" />
+                                        </td>
+                                        <td width="2%">
+                                            <img id="ImgInsuredFilterShow" src="../Img/Scheme.png" title="Show All Packages" style="display: none; cursor: pointer"
+                                                onclick="document.getElementById('chkSchemeOnly').click();" />
+                                            <img id="ImgInsuredFilterHide" src="../Img/NoImage16.png" title="Scheme Packages Only" style="display: none; cursor: pointer"
+                                                onclick="document.getElementById('chkSchemeOnly').click();" />
                                         </td>
                                     </tr>
                                 </table>
@@ -452,7 +478,7 @@
             </div>
         </div>
         <div style="float: left">
-            <div style="float: right; padding: 10px; text-align: right; color: #0066CC; font-size: 13px">
+            <div id="MaxLimitDiv" style="float: right; padding: 10px; text-align: right; color: #0066CC; font-size: 13px">
                 Total Amount:
                 <asp:Label ID="lblMaxCreditLimit" runat="server" Style="font-weight: bold">0.00</asp:Label>
             </div>
