@@ -5,7 +5,7 @@ Namespace Cylaza.Mediware.CAS.Core
     Public Class OpConsultBLL
 
         Public Function GetOpConsultation(ByVal visitNo As String, ByVal patientNo As String, ByVal doctorCode As String, ByVal ipFlag As String) As OpConsultDto
-            Dim consult As New OpConsultDto With {.VisitSlNo = visitNo, .PatientNo = patientNo, .DoctorCode = doctorCode}
+            Dim consult As New OpConsultDto
             Dim dt As DataTable = GetTable("SELECT opn_key, doctors_comment FROM op_consult WHERE visit_no = @p0 AND pt_no = @p1 AND do_code = @p2", visitNo, patientNo, doctorCode)
             If dt.Rows.Count > 0 Then
                 consult.OpnKey = CInt(dt.Rows(0)("opn_key"))
