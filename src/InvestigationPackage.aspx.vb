@@ -245,7 +245,7 @@ Partial Class EMR_InvestigationPackage
                     grdItem.DataSource = dt
                     grdItem.DataBind()
 
-                    CType(grdItem.Rows(CInt(grdItem.Rows.Count - 1)).FindControl("txtApprQty"), HtmlInputText).Focus()
+                    If grdItem.Rows.Count > 0 Then CType(grdItem.Rows(CInt(grdItem.Rows.Count - 1)).FindControl("txtApprQty"), HtmlInputText).Focus()
                     CheckCreditLimit()
             End Select
 

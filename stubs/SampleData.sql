@@ -26,7 +26,8 @@ INSERT INTO package VALUES
     ('PK001', 'Lipid Profile', 'Cholesterol and triglycerides', 'LIPID'),
     ('PK002', 'Thyroid Panel', 'TSH and free T4', 'THYROID'),
     ('PK003', 'Diabetes Screen', 'Fasting sugar and HbA1c', 'SUGAR'),
-    ('PK004', 'Renal Profile', 'Creatinine', 'KIDNEY');
+    ('PK004', 'Renal Profile', 'Creatinine', 'KIDNEY'),
+    ('PK005', 'Vitamin Panel', 'No procedures yet', 'VITAMIN');
 INSERT INTO package_procedure VALUES
     ('PK001', 'LAB01', 1), ('PK001', 'LAB02', 1), ('PK002', 'LAB03', 1), ('PK002', 'LAB04', 1),
     ('PK003', 'LAB05', 1), ('PK003', 'LAB06', 1), ('PK004', 'LAB07', 1);

@@ -52,7 +52,7 @@ Public Class InvestigationPackageTests
         Assert.Equal(100, Regex.Matches(page.Html, "data-pdcode=").Count)
         Assert.Contains("MoveCursorToSearchTextEnd();", page.Html)
         page.Post("__EVENTTARGET", "grdItemSelection", "__EVENTARGUMENT", "Page$2")
-        Assert.Equal(24, Regex.Matches(page.Html, "data-pdcode=").Count)
+        Assert.Equal(25, Regex.Matches(page.Html, "data-pdcode=").Count)
 
         page.Post("txtSearch", "sugar", "btnSearch", "Search")
         Assert.Equal({"PK003"}, PackagesListed(page))
@@ -78,6 +78,13 @@ Public Class InvestigationPackageTests
 
         page.Click(add)
         Assert.Contains("ShowError('Warning','Package Already Added.');", page.Html)
+
+        page = New Browser(Visit2)
+        page.Post("txtSearch", "vitamin", "btnSearch", "Search")
+        page.Click(page.InRow("PK005", "btnAdd"))
+        Assert.Empty(page.Items())
+        Assert.DoesNotContain("Failed to Add Procedure.", page.Html)
+        Assert.Contains("$('#MaxLimitDiv').removeClass('MaxLimit');", page.Html)
     End Sub
 
     <Fact>
