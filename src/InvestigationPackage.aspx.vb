@@ -9,7 +9,7 @@ Imports System.Collections.Generic
 Partial Class EMR_InvestigationPackage
     Inherits System.Web.UI.Page
 
-    Dim _decimalCount As Decimal
+    Dim _decimalCount As Integer
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
@@ -21,7 +21,7 @@ Partial Class EMR_InvestigationPackage
         gFunction.CheckSession()
 
         drHos = obj.GetHospitalSettings
-        _decimalCount = Convert.ToDecimal(drHos.HospitalDecimal)
+        _decimalCount = drHos.HospitalDecimal
         Me.hdnDecimalVal.Value = _decimalCount
 
         If Not IsPostBack Then
@@ -89,7 +89,7 @@ Partial Class EMR_InvestigationPackage
             End If
 
 
-            schemeDT = obj.GetPackages((Me.txtSearch.Value), schemeStr, bEnableInsurance)
+            schemeDT = obj.GetPackages(Me.txtSearch.Value, schemeStr, bEnableInsurance)
             If chk Then
                 For Each drv As DataRow In schemeDT.Rows
                     If drv("SCHEME") = "N" Then
@@ -175,7 +175,7 @@ Partial Class EMR_InvestigationPackage
                     dt.Columns.Add("ApprQty")
                     dt.Columns.Add("PRSlno")
                     Dim dr As DataRow
-                    For i As Integer = 0 To CInt(grdItem.Rows.Count - 1)
+                    For i As Integer = 0 To grdItem.Rows.Count - 1
                         If CType(grdItem.Rows(i).FindControl("hdnPKCode"), HtmlInputHidden).Value = e.CommandArgument And _
                             CType(grdItem.Rows(i).FindControl("hdnStatus"), HtmlInputHidden).Value <> "Removed" Then
                             RunScript("ShowError('Warning','Package Already Added.');", False)
@@ -229,7 +229,7 @@ Partial Class EMR_InvestigationPackage
                                 dr("ItemSlno") = (maxSlnoprodt + 1)
                                 dr("PRslno") = ""
                                 dr("ApprQty") = Val(drv("qty"))
-                                maxSlnoprodt = CInt(maxSlnoprodt + 1)
+                                maxSlnoprodt = maxSlnoprodt + 1
                                 dt.Rows.Add(dr)
 
                             Next
@@ -245,7 +245,7 @@ Partial Class EMR_InvestigationPackage
                     grdItem.DataSource = dt
                     grdItem.DataBind()
 
-                    If grdItem.Rows.Count > 0 Then CType(grdItem.Rows(CInt(grdItem.Rows.Count - 1)).FindControl("txtApprQty"), HtmlInputText).Focus()
+                    If grdItem.Rows.Count > 0 Then CType(grdItem.Rows(grdItem.Rows.Count - 1).FindControl("txtApprQty"), HtmlInputText).Focus()
                     CheckCreditLimit()
             End Select
 
@@ -318,7 +318,7 @@ Partial Class EMR_InvestigationPackage
                     End Select
                 Else
 
-                    txtTotalSchemeAmount.Value = FormatNumber(CDbl(txtSchemeAmtOther.Value), CInt(_decimalCount))
+                    txtTotalSchemeAmount.Value = FormatNumber(CDbl(txtSchemeAmtOther.Value), _decimalCount)
 
                 End If
             Else
@@ -369,7 +369,7 @@ Partial Class EMR_InvestigationPackage
 
                 End If
 
-                For i As Integer = 0 To CInt(grdItem.Rows.Count - 1)
+                For i As Integer = 0 To grdItem.Rows.Count - 1
                     Dim objselectItem As New InvestigationPackageDTO
                     objselectItem.PackageCode = CType(grdItem.Rows(i).FindControl("hdnPKCode"), HtmlInputHidden).Value
                     objselectItem.ProcedureCode = CType(grdItem.Rows(i).FindControl("hdnPdCode"), HtmlInputHidden).Value
@@ -391,10 +391,10 @@ Partial Class EMR_InvestigationPackage
                     If (CDbl(lblMaxCreditLimit.Text) < CDbl(txtTotalSchemeAmount.Value) And CDbl(lblMaxCreditLimit.Text) > 0 And CType(grdItem.Rows(i).FindControl("txtScheme"), HtmlInputHidden).Value = "I") Then
                         objselectItem.ApprovalRequired = True
                     Else
-                        objselectItem.ApprovalRequired = IIf(CType(grdItem.Rows(i).FindControl("txtApprovalRequired"), HtmlInputHidden).Value = "Y", True, False)
+                        objselectItem.ApprovalRequired = CType(grdItem.Rows(i).FindControl("txtApprovalRequired"), HtmlInputHidden).Value = "Y"
                     End If
 
-                    objselectItem.ItemEditted = IIf(CType(grdItem.Rows(i).FindControl("hdnStatus"), HtmlInputHidden).Value = "New", False, True)
+                    objselectItem.ItemEditted = CType(grdItem.Rows(i).FindControl("hdnStatus"), HtmlInputHidden).Value <> "New"
                     objselectItem.Removed = Not grdItem.Rows(i).Visible
                     objselectItem.Rate = Val(CType(grdItem.Rows(i).FindControl("hdnRate"), HtmlInputHidden).Value)
                     objselectItem.UserCode = CType(Session("UserCode"), String)
@@ -417,7 +417,7 @@ Partial Class EMR_InvestigationPackage
 
                 If (dpSelect.SelectedIndex = 0) Then
                     objOpd.Priority = "L"
-                ElseIf (dpSelect.SelectedIndex = "1") Then
+                ElseIf (dpSelect.SelectedIndex = 1) Then
                     objOpd.Priority = "H"
                 End If
 
@@ -489,7 +489,7 @@ Partial Class EMR_InvestigationPackage
                     dt.Columns.Add("PRSlno")
                     dt.Columns.Add("ApprQty")
 
-                    For i As Integer = 0 To CInt(grdItem.Rows.Count - 1)
+                    For i As Integer = 0 To grdItem.Rows.Count - 1
                         Dim strArrayDetails() As String = e.CommandArgument.ToString.Split(";"c)
                         hdnPkg = CType(grdItem.Rows(i).FindControl("hdnStatus"), HtmlInputHidden)
                         If (strArrayDetails(1) <> CType(grdItem.Rows(i).FindControl("hdnPKCode"), HtmlInputHidden).Value Or hdnPkg.Value = "Saved") Then
@@ -509,7 +509,7 @@ Partial Class EMR_InvestigationPackage
                             If strArrayDetails(1) = datarw("PkCode") Then
                                 datarw("Status") = "Removed"
                             End If
-                            If CInt(rows.RowIndex) = i And hdnPkg.Value = "Saved" Then
+                            If rows.RowIndex = i And hdnPkg.Value = "Saved" Then
 
                                 datarw("Status") = "Removed"
 
@@ -647,12 +647,12 @@ Partial Class EMR_InvestigationPackage
                 hdnItem = CType(e.Row.FindControl("hdnStatus"), HtmlInputHidden)
                 If hdnItem.Value <> "Removed" Then
                     If txtbldStatus.Value = "Y" Then
-                        lblBilledAmt.Text = FormatNumber(lblBilledAmt.Text + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, CInt(_decimalCount))
+                        lblBilledAmt.Text = FormatNumber(lblBilledAmt.Text + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, _decimalCount)
                     Else
-                        lblUnbilledAmt.Text = FormatNumber(lblUnbilledAmt.Text + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, CInt(_decimalCount))
+                        lblUnbilledAmt.Text = FormatNumber(lblUnbilledAmt.Text + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, _decimalCount)
                     End If
                     If CType(e.Row.FindControl("txtScheme"), HtmlInputHidden).Value = "I" Then
-                        txtSchemeAmount.Value = FormatNumber(txtSchemeAmount.Value + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, CInt(_decimalCount))
+                        txtSchemeAmount.Value = FormatNumber(txtSchemeAmount.Value + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, _decimalCount)
                     End If
                 End If
             End If
