@@ -13,10 +13,9 @@ Partial Class EMR_InvestigationPackage
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim drDoc As New DoctorSettingsDto
+        Dim drDoc As DoctorSettingsDto
         Dim drHos As HospitalSettingsDto
         Dim obj As New SettingsBLL
-        drHos = New HospitalSettingsDto
         Dim gFunction As New GenFunction
         gFunction.CheckSession()
 
@@ -29,7 +28,6 @@ Partial Class EMR_InvestigationPackage
             LoadItems()
 
             drDoc = obj.GetDoctorSettings(Request("DoCode"))
-            drHos = obj.GetHospitalSettings()
 
             ViewState("DiagnosisMust") = drDoc.DoctorDiagMandatory
             LoadInvestigations()
@@ -51,13 +49,12 @@ Partial Class EMR_InvestigationPackage
     Private Function LoadItems() As Boolean
         Try
             Dim obj As New InvestigationPackageBLL
-            Dim oVisit As New VisitDto
+            Dim oVisit As VisitDto
             Dim objbll As New VisitBLL
             Dim objInsBll As New InsuranceBLL
-            Dim objInsDto As New InsuranceDto
-            Dim schemeDT As New DataTable
+            Dim objInsDto As InsuranceDto
+            Dim schemeDT As DataTable
 
-            Dim strhInsNo As String = ""
             Dim bEnableInsurance As Boolean = False
             oVisit = objbll.GetVisit(Request("VisitNo"), Request("Pt_no"), Request("DoCode"), "")
             If oVisit.InsuranceNo.Length > 0 Then
@@ -146,15 +143,13 @@ Partial Class EMR_InvestigationPackage
     Protected Sub grdItemSelection_RowCommand(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewCommandEventArgs) Handles grdItemSelection.RowCommand
 
         Try
-            Dim dtDisp As New DataTable
+            Dim dtDisp As DataTable
             Dim objbll As New InvestigationPackageBLL
             Dim dt As New DataTable
             Dim bEnableInsurance As Boolean = False
             Dim maxSlnoprodt As Integer = 0
             Select Case e.CommandName
                 Case "AddItem"
-
-                    Dim rows As GridViewRow = CType(CType(e.CommandSource, Control).Parent.Parent, GridViewRow)
 
                     dt.Columns.Add("pkCode")
                     dt.Columns.Add("pkgDesc")
@@ -261,14 +256,13 @@ Partial Class EMR_InvestigationPackage
     Private Function LoadInvestigations() As Boolean
 
         Dim obj As New InvestigationPackageBLL
-        Dim Objd As New OpConsultDto
+        Dim Objd As OpConsultDto
         Dim opbll As New OpConsultBLL
         Dim diagbl As New DiagnosisBLL
         Dim gFunction As New GenFunction
         Dim dtconsult As New DataTable
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Dim dateV As Date
-        Dim rowcount As Integer = 0
 
         Try
 
@@ -342,15 +336,12 @@ Partial Class EMR_InvestigationPackage
     Private Function SaveInvestigation() As Boolean
         Try
             Dim objPD As New InvestigationPackageBLL
-            Dim objPkg As List(Of InvestigationPackageDTO)
-            objPkg = New List(Of InvestigationPackageDTO)
-            Dim dtopdisp As New DataTable
+            Dim objPkg As New List(Of InvestigationPackageDTO)
             Dim objOpd As New OpConsultDto
             Dim gFunction As New GenFunction
             Dim visitDate As Date
-            Dim objset As SettingsBLL
-            objset = New SettingsBLL
-            Dim objhossetting As New HospitalSettingsDto
+            Dim objset As New SettingsBLL
+            Dim objhossetting As HospitalSettingsDto
             Dim strOutletVal As String = ""
 
             Try
@@ -434,8 +425,7 @@ Partial Class EMR_InvestigationPackage
 
             Catch ex As Exception
 
-                Dim gFunction1 As New GenFunction
-                gFunction1.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+                gFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
                 RunScript("ShowError('Error','Failed to Save Investigation');", False)
                 Return False
             End Try
@@ -461,7 +451,7 @@ Partial Class EMR_InvestigationPackage
     Protected Sub grdItem_RowCommand(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewCommandEventArgs) Handles grdItem.RowCommand
         Dim dt As New DataTable
         Dim rows As GridViewRow = CType(CType(e.CommandSource, Control).Parent.Parent, GridViewRow)
-        Dim hdnPkg As New HtmlInputHidden
+        Dim hdnPkg As HtmlInputHidden
         Dim objinbll As New InvestigationBLL
         Try
 
@@ -560,17 +550,17 @@ Partial Class EMR_InvestigationPackage
     Protected Sub grdItem_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grdItem.RowDataBound
         Try
             If e.Row.RowType = DataControlRowType.DataRow Then
-                Dim hdnItem As New HtmlInputHidden
+                Dim hdnItem As HtmlInputHidden
                 hdnItem = CType(e.Row.FindControl("hdnStatus"), HtmlInputHidden)
                 If hdnItem.Value = "Removed" Then
                     e.Row.Visible = False
                 End If
 
-                Dim txtQty As New HtmlInputText
-                Dim txtbldStatus As New HtmlInputHidden
-                Dim ImgApproval As New HtmlImage
+                Dim txtQty As HtmlInputText
+                Dim txtbldStatus As HtmlInputHidden
+                Dim ImgApproval As HtmlImage
                 Dim imgBillStatus As HtmlImage
-                Dim imgInsurance As New HtmlImage
+                Dim imgInsurance As HtmlImage
 
                 imgInsurance = CType(e.Row.FindControl("imgInsurance"), HtmlImage)
                 Dim SchmeCheck As String
@@ -644,7 +634,6 @@ Partial Class EMR_InvestigationPackage
                 End If
                 txtQty = CType(e.Row.FindControl("txtQty"), HtmlInputText)
                 txtbldStatus = CType(e.Row.FindControl("txtBilledStatus"), HtmlInputHidden)
-                hdnItem = CType(e.Row.FindControl("hdnStatus"), HtmlInputHidden)
                 If hdnItem.Value <> "Removed" Then
                     If txtbldStatus.Value = "Y" Then
                         lblBilledAmt.Text = FormatNumber(lblBilledAmt.Text + (Val(txtQty.Value)) * CType(e.Row.FindControl("hdnRate"), HtmlInputHidden).Value, _decimalCount)
