@@ -147,7 +147,7 @@ Partial Class EMR_InvestigationPackage
             Dim objbll As New InvestigationPackageBLL
             Dim dt As New DataTable
             Dim bEnableInsurance As Boolean = False
-            Dim maxSlnoprodt As Integer = 0
+            Dim maxItemSlno As Integer = 0
             Select Case e.CommandName
                 Case "AddItem"
 
@@ -194,7 +194,7 @@ Partial Class EMR_InvestigationPackage
                         dr("ApprQty") = CType(grdItem.Rows(i).FindControl("txtApprQty"), HtmlInputText).Value
                         dr("PRslno") = CType(grdItem.Rows(i).FindControl("hdnPrSlno"), HtmlInputHidden).Value
 
-                        maxSlnoprodt = CInt(Val(dr("ItemSlno")))
+                        maxItemSlno = CInt(Val(dr("ItemSlno")))
                         dt.Rows.Add(dr)
                     Next
                     If Me.hdnInsuranceNo.Value <> "" Then
@@ -221,10 +221,10 @@ Partial Class EMR_InvestigationPackage
                                 dr("ApprovalStatus") = ""
                                 dr("Billed") = "N"
                                 dr("Status") = "New"
-                                dr("ItemSlno") = (maxSlnoprodt + 1)
+                                dr("ItemSlno") = (maxItemSlno + 1)
                                 dr("PRslno") = ""
                                 dr("ApprQty") = Val(drv("qty"))
-                                maxSlnoprodt = maxSlnoprodt + 1
+                                maxItemSlno = maxItemSlno + 1
                                 dt.Rows.Add(dr)
 
                             Next
@@ -256,7 +256,7 @@ Partial Class EMR_InvestigationPackage
     Private Function LoadInvestigations() As Boolean
 
         Dim obj As New InvestigationPackageBLL
-        Dim Objd As OpConsultDto
+        Dim objOpd As OpConsultDto
         Dim opbll As New OpConsultBLL
         Dim diagbl As New DiagnosisBLL
         Dim gFunction As New GenFunction
@@ -271,13 +271,13 @@ Partial Class EMR_InvestigationPackage
                 Return False
             End If
 
-            Objd = opbll.GetOpConsultation(Request("VisitNo"), Request("pt_no"), Request("DoCode"), "N")
-            Me.hdnOpnKey.Value = Objd.OpnKey
+            objOpd = opbll.GetOpConsultation(Request("VisitNo"), Request("pt_no"), Request("DoCode"), "N")
+            Me.hdnOpnKey.Value = objOpd.OpnKey
 
-            If (Objd.OpnKey > 0) Then
+            If (objOpd.OpnKey > 0) Then
 
                 If ViewState("DiagnosisMust") = "Y" Then
-                    dt = diagbl.LoadDiagnosis(Request("pt_no"), Objd.OpnKey, "", "")
+                    dt = diagbl.LoadDiagnosis(Request("pt_no"), objOpd.OpnKey, "", "")
 
                     If dt.Select("ICD_LEVEL=1").Length <= 0 Then
                         RunScript("ShowError('Warning','Investigation not allowed without principal diagnosis.');", False)
@@ -286,14 +286,14 @@ Partial Class EMR_InvestigationPackage
 
                 End If
 
-                dtconsult = obj.LoadInvestigations(Objd.OpnKey)
+                dtconsult = obj.LoadInvestigations(objOpd.OpnKey)
 
                 Dim column As New DataColumn
 
                 column.ColumnName = "Status"
                 column.DefaultValue = "Saved"
                 dtconsult.Columns.Add(column)
-                txtComment.Value = Objd.DoctorsComment
+                txtComment.Value = objOpd.DoctorsComment
 
                 lblUnbilledAmt.Text = "0.00"
                 lblBilledAmt.Text = "0.00"
@@ -450,8 +450,8 @@ Partial Class EMR_InvestigationPackage
 
     Protected Sub grdItem_RowCommand(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewCommandEventArgs) Handles grdItem.RowCommand
         Dim dt As New DataTable
-        Dim rows As GridViewRow = CType(CType(e.CommandSource, Control).Parent.Parent, GridViewRow)
-        Dim hdnPkg As HtmlInputHidden
+        Dim row As GridViewRow = CType(CType(e.CommandSource, Control).Parent.Parent, GridViewRow)
+        Dim hdnItem As HtmlInputHidden
         Dim objinbll As New InvestigationBLL
         Try
 
@@ -481,8 +481,8 @@ Partial Class EMR_InvestigationPackage
 
                     For i As Integer = 0 To grdItem.Rows.Count - 1
                         Dim strArrayDetails() As String = e.CommandArgument.ToString.Split(";"c)
-                        hdnPkg = CType(grdItem.Rows(i).FindControl("hdnStatus"), HtmlInputHidden)
-                        If (strArrayDetails(1) <> CType(grdItem.Rows(i).FindControl("hdnPKCode"), HtmlInputHidden).Value Or hdnPkg.Value = "Saved") Then
+                        hdnItem = CType(grdItem.Rows(i).FindControl("hdnStatus"), HtmlInputHidden)
+                        If (strArrayDetails(1) <> CType(grdItem.Rows(i).FindControl("hdnPKCode"), HtmlInputHidden).Value Or hdnItem.Value = "Saved") Then
                             datarw = dt.NewRow()
                             datarw("PkCode") = CType(grdItem.Rows(i).FindControl("hdnPKCode"), HtmlInputHidden).Value
                             datarw("pkgDesc") = CType(grdItem.Rows(i).FindControl("divPkgItem"), HtmlGenericControl).InnerText
@@ -499,7 +499,7 @@ Partial Class EMR_InvestigationPackage
                             If strArrayDetails(1) = datarw("PkCode") Then
                                 datarw("Status") = "Removed"
                             End If
-                            If rows.RowIndex = i And hdnPkg.Value = "Saved" Then
+                            If row.RowIndex = i And hdnItem.Value = "Saved" Then
 
                                 datarw("Status") = "Removed"
 
@@ -535,7 +535,7 @@ Partial Class EMR_InvestigationPackage
 
     End Sub
 
-    Protected Sub btnSave_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btSave.Click
+    Protected Sub btSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btSave.Click
         SaveInvestigation()
 
     End Sub
@@ -654,8 +654,8 @@ Partial Class EMR_InvestigationPackage
 
     Private Sub DisableControls()
         Try
-            Dim brl As New OpConsultBLL
-            If Not brl.IsEditable(Request("VisitNo"), Request("pt_no"), Request("DoCode")) Then
+            Dim opbll As New OpConsultBLL
+            If Not opbll.IsEditable(Request("VisitNo"), Request("pt_no"), Request("DoCode")) Then
                 RunScript("   $('input, select,  textarea, #btnPrint, #btnSave').attr('disabled','disabled'); ", True)
             End If
         Catch ex As Exception
@@ -667,17 +667,17 @@ Partial Class EMR_InvestigationPackage
     Private Sub CheckCreditLimit()
         Dim gfun As New GenFunction
         Dim objbll As New InvestigationBLL
-        Dim strCS As String
-        Dim cusName As String
+        Dim strCreditStatus As String
+        Dim customerCode As String
         Dim dateV As Date = New Date
         Try
 
 
             If Request("CreditCheck") = "Y" Then
                 gfun.ConvertToDate(Request("VisitDate"), dateV, "dd/MM/yyyy")
-                cusName = objbll.GetCustomer(Request("VisitNo"), Request("Pt_no"), Request("DoCode"))
-                strCS = objbll.GetPatientCreditLimit(Request("Pt_no"), cusName, dateV, txtTotalSchemeAmount.Value)
-                If strCS = "A" Or strCS = "B" Then
+                customerCode = objbll.GetCustomer(Request("VisitNo"), Request("Pt_no"), Request("DoCode"))
+                strCreditStatus = objbll.GetPatientCreditLimit(Request("Pt_no"), customerCode, dateV, txtTotalSchemeAmount.Value)
+                If strCreditStatus = "A" Or strCreditStatus = "B" Then
                     RunScript("$('#MaxLimitDiv').addClass('MaxLimit');", True)
                     RunScript("$('#MaxLimitDiv').effect('pulsate',3000);", True)
                 Else
